@@ -64,6 +64,9 @@ Module ModuleSCEET
     End Function
 
     Public Sub Loguj(ByVal fc_text As String)
+        My.Application.Log.WriteEntry(fc_text)
+        ' The file log buffers its lines, and Mono does not flush it when the program ends.
+        My.Application.Log.DefaultFileLogWriter.Flush()
     End Sub
 
     ''' <summary>

@@ -1,0 +1,3 @@
+Public Class CDlgCertPwd
+
+End Class

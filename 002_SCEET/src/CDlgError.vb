@@ -1,0 +1,3 @@
+Public Class CDlgError
+
+End Class
