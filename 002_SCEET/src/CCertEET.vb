@@ -19,7 +19,7 @@ Public Class CCertEET
             ' ls_ret carries the reason the key failed to load.
             If _RSA Is Nothing Then Throw New Exception("Chyba čtení formátu PKCS8 " + ls_ret)
             _Params = _RSA.ExportParameters(True)
-            _TypeCert = _type
+            _TypeCert = _type.ToUpper
         ElseIf _type.ToUpper = "PKCS12" Then
             Dim dlgcertpwd As New CDlgCertPwd
             If dlgcertpwd.ShowDialog <> DialogResult.OK Then
@@ -38,7 +38,7 @@ Public Class CCertEET
             ' ExportParameters(True) needs the private key to be exportable, which the
             ' Exportable flag above allows.
             _Params = _RSA.ExportParameters(True)
-            _TypeCert = _type
+            _TypeCert = _type.ToUpper
 
             ' Convert.ToByte throws OverflowException when the UTF-8 password is over 255
             ' bytes, so the one-byte length prefix caps it there.

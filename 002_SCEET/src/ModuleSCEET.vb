@@ -30,8 +30,8 @@ Module ModuleSCEET
     ''' </summary>
     Public Function NormalizeHexString(ByVal _text As String, ByVal _size As Integer, ByVal _name As String) As String
 
-        If _text.Length \ 2 > _size Then
-            Throw New Exception(_name & " size error: " & CStr(_text.Length.ToString() \ 2) & " > " & _size.ToString() & "!")
+        If (_text.Length + 1) \ 2 > _size Then
+            Throw New Exception(_name & " size error: " & CStr((_text.Length + 1) \ 2) & " > " & _size.ToString() & "!")
         End If
 
         If _text.Length < _size * 2 Then

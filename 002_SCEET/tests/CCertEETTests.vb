@@ -61,6 +61,9 @@ Public Class CCertEETTests
         Assert.Equal(BigInteger.One, Hex(params, 1296, 256) * BigInteger.Pow(2, 1024) Mod p)
         Assert.Equal(BigInteger.Pow(2, 32) - 1, p * Hex(params, 1552, 8) Mod BigInteger.Pow(2, 32))
         Assert.Equal(BigInteger.One, Hex(params, 2072, 256) * BigInteger.Pow(2, 1024) Mod q)
+        ' Each field is padded to its size, and a value one digit too long is refused.
+        Assert.Equal("0ABC", NormalizeHexString("ABC", 2, "Modulus"))
+        Assert.Equal("Modulus size error: 3 > 2!", Assert.Throws(Of Exception)(Function() NormalizeHexString("ABCDE", 2, "Modulus")).Message)
         ' Each step of GetParams is written to the program's log.
         Dim logFile As String = Global.SCEET.My.MyProject.Application.Log.DefaultFileLogWriter.FullLogFileName
         Assert.EndsWith(vbTab & "data13 " & Environment.NewLine, File.ReadAllText(logFile))
