@@ -10,12 +10,10 @@ namespace BigInt {
         public  BigInteger _bigInt;
 
         public JavaBigInt() {
-            _bigInt = null;
             this._bigInt = new BigInteger("0");
         }
 
         public JavaBigInt(String _strValue, int _radix) {
-            _bigInt = null;
             this._bigInt = new BigInteger(_strValue, _radix);
         }
 
@@ -24,7 +22,7 @@ namespace BigInt {
         }
 
         public virtual String ToHexString() {
-            return _bigInt.toString(0x10);
+            return _bigInt.toString(16);
         }
 
         /// <summary>
