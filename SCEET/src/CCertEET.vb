@@ -46,7 +46,7 @@ Public Class CCertEET
             Dim b_cert As Byte() = IO.File.ReadAllBytes(_filename)
             ' For example, a 5-byte password and a 1000-byte file give 1006 bytes, and the
             ' certificate starts at offset 6.
-            Dim b_PwdCertificate As Byte() = CType(Array.CreateInstance(GetType(System.Byte), 1 + b_pwd.Length + b_cert.Length), System.Byte())
+            Dim b_PwdCertificate As Byte() = New Byte(b_pwd.Length + b_cert.Length) {}
             'prvý byte je délka hesla
             'potom jde heslo (password)
             'potom jde certifikát
@@ -198,12 +198,11 @@ Public Class CCertEET
         If _RSA Is Nothing Then Return ""
 
         'InverseQ mod P
-        Dim primePBigInt As BigInt.JavaBigInt, publicExponent As BigInt.JavaBigInt, result As BigInt.JavaBigInt
+        Dim primePBigInt As BigInt.JavaBigInt, inverseQBigInt As BigInt.JavaBigInt, result As BigInt.JavaBigInt
         primePBigInt = New BigInt.JavaBigInt(BytesAsHexString(_Params.P), 16)
-        ' publicExponent holds InverseQ here, not e. Reducing it mod P only changes a value
-        ' that is not already below P.
-        publicExponent = New BigInt.JavaBigInt(BytesAsHexString(_Params.InverseQ), 16)
-        result = publicExponent.mod(primePBigInt)
+        ' Reducing InverseQ mod P only changes a value that is not already below P.
+        inverseQBigInt = New BigInt.JavaBigInt(BytesAsHexString(_Params.InverseQ), 16)
+        result = inverseQBigInt.mod(primePBigInt)
         Return NormalizeHexString(result.ToHexString().ToUpper, _size, "CrtCoefficient")
     End Function
 
